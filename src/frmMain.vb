@@ -34,16 +34,6 @@ Public Class frmMain
 
 #Region " メインフォームイベント "
 
-    Private Sub btnTest_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Try
-            Dim s(0) As String
-            s = TestM(s)
-
-        Catch ex As Exception
-            MsgBox("catch")
-
-        End Try
-    End Sub
     Private Sub Test()
         Dim FN As String = "D:\Visual Studio 2008\Projects\AccessLooker\Materials\Access_VBA基礎\Access_VBA基礎\練習ドリル_基礎解答\総合練習ドリル1_解答.mdb"
         DA.SelectCommand.Connection = CN
@@ -485,7 +475,6 @@ Public Class frmMain
                            AnchorStyles.Bottom)
 
                 .ReadOnly = True
-                .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
                 .AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
                 .RowHeadersWidthSizeMode = DataGridViewRowHeadersWidthSizeMode.DisableResizing
                 .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing
@@ -508,9 +497,12 @@ Public Class frmMain
             DA.Fill(DS, TN(i))
 
             With DGVs(i)
-
+                ' Mono binds a grid again when its handle is created, so the handle is made before
+                ' binding, and the column auto-size is set only once the columns are bound.
+                Dim hWnd As IntPtr = .Handle
                 .DataSource = DS
                 .DataMember = TN(i)
+                .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
 
                 For j As Integer = 0 To .ColumnCount - 1
                     ' The column format is guessed from the first row's value. Date columns get a
