@@ -3,9 +3,7 @@ Public Class FormTests
     <Fact>
     Public Sub MainFormStartsWithOperationsDisabled()
         Ui.Run(Sub()
-                   Dim f As frmMain = Global.AccessLooker.My.MyProject.Forms.frmMain
-                   f.Show()
-                   Application.DoEvents()
+                   Dim f As frmMain = Ui.MainForm()
 
                    Assert.Equal("AccessLooker", f.Text)
                    Assert.False(f.grpOperate.Enabled)

@@ -49,31 +49,65 @@ Module Ui
         Next
     End Sub
 
-    ''' <summary>ダイアログの、DialogResult が result のボタンを押す答え。</summary>
+    ''' <summary>ダイアログを result で閉じる答え（MsgBox の OK、キャンセルなど）。</summary>
     Public Function Press(ByVal result As DialogResult) As Action(Of Form)
-        Return Sub(f) f.Controls.OfType(Of Button).First(Function(b) b.DialogResult = result).PerformClick()
+        Return Sub(f) f.DialogResult = result
+    End Function
+
+    ''' <summary>dlgSearch の項目（名前, 値, 名前, 値, ...）に値を入れて OK を押す答え。</summary>
+    Public Function Search(ByVal ParamArray criteria() As String) As Action(Of Form)
+        Return Sub(f)
+                   Dim items As Control.ControlCollection = CType(f, dlgSearch).pnlData.Controls
+                   For i As Integer = 0 To criteria.Length - 1 Step 2
+                       Dim name As String = criteria(i)
+                       Dim label As Label = items.OfType(Of Label).First(Function(l) l.Text = name)
+                       items(items.IndexOf(label) + 1).Text = criteria(i + 1)
+                   Next
+                   CType(f, dlgSearch).OK_Button.PerformClick()
+               End Sub
     End Function
 
     Private Sub AnswerDialog(ByVal sender As Object, ByVal e As EventArgs)
         Handled.RemoveAll(Function(f) Not f.Visible)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If f.Modal AndAlso f.Visible AndAlso Not Handled.Contains(f) AndAlso Answers.Count > 0 Then
+            If f.Modal AndAlso f.Visible AndAlso Not Handled.Contains(f) Then
                 Handled.Add(f)
                 Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 If text IsNot Nothing Then Messages.Add(text.GetValue(f))
                 ' 答えは Tick の外で実行します（答えが開く次のダイアログにもこのタイマーが届くように）。
-                f.BeginInvoke(Answers.Dequeue(), f)
+                ' 答えの無いダイアログは、テストが止まらないようにキャンセルで閉じます。
+                If Answers.Count > 0 Then
+                    f.BeginInvoke(Answers.Dequeue(), f)
+                Else
+                    Messages.Add("(答えの無いダイアログ) " & f.Text)
+                    f.BeginInvoke(New Action(Sub() f.DialogResult = DialogResult.Cancel))
+                End If
             End If
         Next
     End Sub
 
+    ''' <summary>既定インスタンスの frmMain を、My.Application と同じように作って表示します。</summary>
+    Public Function MainForm() As frmMain
+        Dim f As frmMain = Global.AccessLooker.My.MyProject.Forms.frmMain
+        f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    ''' <summary>ファイルを開くダイアログの後ろの処理（OpenFile）で tests/data のファイルを開きます。</summary>
+    Public Sub Open(ByVal f As frmMain, ByVal name As String)
+        CallPrivate(f, "OpenFile", IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", name))
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>グリッドに表示されたデータ行（新規行を除く）の col 列の値。</summary>
+    Public Function Column(ByVal grid As DataGridView, ByVal col As Integer) As Object()
+        Return grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells(col).Value).ToArray()
+    End Function
+
     ''' <summary>フォームの Private メソッドを呼びます（ダイアログの後ろの処理を直接呼ぶとき）。</summary>
     Public Function CallPrivate(ByVal target As Object, ByVal name As String, ByVal ParamArray args() As Object) As Object
         Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
-    End Function
-
-    Public Function DataFile(ByVal name As String) As String
-        Return IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", name)
     End Function
 
 End Module
