@@ -185,10 +185,13 @@ Public Class frmMain
             DrawValue(e)
 
             ' DrawPoint is recomputed for every page but comes out the same, so DrawCount walks it
-            ' one page at a time. The last point ends the job.
+            ' one page at a time. The last point ends the job, and the next job starts again from
+            ' the first page.
             If DrawCount < DrawPoint.Length - 1 Then
                 DrawCount += 1
                 e.HasMorePages = True
+            Else
+                DrawCount = 0
             End If
 
         Catch ex As Exception
@@ -614,9 +617,10 @@ Public Class frmMain
                 With DGVs(currentTab).Rows(m).Cells(j)
                     Dim str As String = .Value.ToString
                     Dim AdjustX As Integer = 0
-                    If IsDate(str) Then
+                    If IsDate(str) AndAlso str.Length > 10 Then
                         ' Keeps only the first 10 characters of date text. This assumes the text
-                        ' starts with a yyyy/MM/dd date.
+                        ' starts with a yyyy/MM/dd date. Shorter text that IsDate accepts, such as
+                        ' 1.5, is printed as it is.
                         str = str.Substring(0, 10)
                     End If
 
@@ -687,7 +691,8 @@ Public Class frmMain
                     End If
 
                     drawEnd(j) = m
-                    total = 0
+                    ' Column m opens the next band, so its width starts that band's total.
+                    total = width
                     j += 1
 
                 End If

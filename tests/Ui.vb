@@ -100,6 +100,14 @@ Module Ui
         Application.DoEvents()
     End Sub
 
+    ''' <summary>プレビューの印刷ボタンと同じく PD で印刷し、ページの画像を返します。</summary>
+    Public Function Print(ByVal f As frmMain) As Printing.PreviewPageInfo()
+        Dim controller As New Printing.PreviewPrintController
+        f.PD.PrintController = controller
+        f.PD.Print()
+        Return controller.GetPreviewPageInfo()
+    End Function
+
     ''' <summary>グリッドに表示されたデータ行（新規行を除く）の col 列の値。</summary>
     Public Function Column(ByVal grid As DataGridView, ByVal col As Integer) As Object()
         Return grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells(col).Value).ToArray()
