@@ -277,9 +277,9 @@ Public Class frmMain
     Private Sub bgWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgWorker.RunWorkerCompleted
 
         Try
-            dlgWait.Visible = False
-            ' Excel is shown only once every sheet is filled. Hiding dlgWait ends its modal
-            ' ShowDialog.
+            dlgWait.Close()
+            ' Excel is shown only once every sheet is filled. Closing dlgWait ends its modal
+            ' ShowDialog (Mono leaves this window disabled when the dialog is only hidden).
             EX.Visible = True
 
         Catch ex As Exception

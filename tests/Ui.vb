@@ -12,33 +12,53 @@ Module Ui
     Private ReadOnly Answers As New Queue(Of Action(Of Form))
     Private ReadOnly Handled As New List(Of Form)
 
-    ''' <summary>
-    ''' 新しい STA スレッドで body を実行し、その中で起きた例外（Assert の失敗も）を投げ直します。
-    ''' 既定インスタンスはスレッドごとなので、テストごとに新しい frmMain で始まります。
-    ''' </summary>
-    Public Sub Run(ByVal body As Action)
-        Dim err As Exception = Nothing
+    ''' <summary>テストを順に実行する、ただ一つの UI スレッド（STA）への仕事。</summary>
+    Private ReadOnly Work As New Concurrent.BlockingCollection(Of Action)
+    Private ReadOnly UiThread As Threading.Thread = StartUiThread()
+
+    Private Function StartUiThread() As Threading.Thread
         Dim t As New Threading.Thread(Sub()
+                                         ' Application.Run と同じく、BackgroundWorker の通知が UI スレッドに届くように。
+                                         ' （Mono の WindowsFormsSynchronizationContext は最初に作ったスレッドに届けます。）
+                                         Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
                                          Dim timer As New Timer With {.Interval = 50}
                                          AddHandler timer.Tick, AddressOf AnswerDialog
                                          timer.Start()
-                                         Try
-                                             body()
-                                         Catch ex As Exception
-                                             err = ex
-                                         Finally
-                                             timer.Dispose()
-                                             For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                                 f.Dispose()
-                                             Next
-                                         End Try
+                                         For Each job As Action In Work.GetConsumingEnumerable()
+                                             job()
+                                         Next
                                      End Sub)
+        t.SetApartmentState(Threading.ApartmentState.STA)
+        t.IsBackground = True
+        t.Start()
+        Return t
+    End Function
+
+    ''' <summary>
+    ''' UI スレッドで body を実行し、その中で起きた例外（Assert の失敗も）を投げ直します。
+    ''' 終わると既定インスタンスを捨てるので、テストごとに新しい frmMain で始まります。
+    ''' </summary>
+    Public Sub Run(ByVal body As Action)
+        Dim err As Exception = Nothing
+        Dim done As New Threading.ManualResetEventSlim
         Messages.Clear()
         Answers.Clear()
         Handled.Clear()
-        t.SetApartmentState(Threading.ApartmentState.STA)
-        t.Start()
-        t.Join()
+        Work.Add(Sub()
+                     Try
+                         body()
+                     Catch ex As Exception
+                         err = ex
+                     Finally
+                         With Global.AccessLooker.My.MyProject.Forms
+                             .frmMain = Nothing
+                             .dlgSearch = Nothing
+                             .dlgWait = Nothing
+                         End With
+                         done.Set()
+                     End Try
+                 End Sub)
+        If Not done.Wait(TimeSpan.FromMinutes(1)) Then Throw New TimeoutException("フォームが閉じません（モーダルのまま）")
         If err IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(err).Throw()
     End Sub
 
@@ -75,13 +95,8 @@ Module Ui
                 Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 If text IsNot Nothing Then Messages.Add(text.GetValue(f))
                 ' 答えは Tick の外で実行します（答えが開く次のダイアログにもこのタイマーが届くように）。
-                ' 答えの無いダイアログは、テストが止まらないようにキャンセルで閉じます。
-                If Answers.Count > 0 Then
-                    f.BeginInvoke(Answers.Dequeue(), f)
-                Else
-                    Messages.Add("(答えの無いダイアログ) " & f.Text)
-                    f.BeginInvoke(New Action(Sub() f.DialogResult = DialogResult.Cancel))
-                End If
+                ' 答えの無いダイアログ（dlgWait など）は、自分で閉じるのを待ちます。
+                If Answers.Count > 0 Then f.BeginInvoke(Answers.Dequeue(), f)
             End If
         Next
     End Sub
@@ -96,7 +111,8 @@ Module Ui
 
     ''' <summary>ファイルを開くダイアログの後ろの処理（OpenFile）で tests/data のファイルを開きます。</summary>
     Public Sub Open(ByVal f As frmMain, ByVal name As String)
-        CallPrivate(f, "OpenFile", IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", name))
+        Dim openFile As MethodInfo = GetType(frmMain).GetMethod("OpenFile", BindingFlags.NonPublic Or BindingFlags.Instance)
+        openFile.Invoke(f, {IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", name)})
         Application.DoEvents()
     End Sub
 
@@ -111,11 +127,6 @@ Module Ui
     ''' <summary>グリッドに表示されたデータ行（新規行を除く）の col 列の値。</summary>
     Public Function Column(ByVal grid As DataGridView, ByVal col As Integer) As Object()
         Return grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells(col).Value).ToArray()
-    End Function
-
-    ''' <summary>フォームの Private メソッドを呼びます（ダイアログの後ろの処理を直接呼ぶとき）。</summary>
-    Public Function CallPrivate(ByVal target As Object, ByVal name As String, ByVal ParamArray args() As Object) As Object
-        Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
     End Function
 
 End Module
