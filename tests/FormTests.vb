@@ -11,4 +11,12 @@ Public Class FormTests
                End Sub)
     End Sub
 
+    <Fact>
+    Public Sub CompiledHelpFileSitsBesideTheProgram()
+        Dim folder As String = IO.Path.GetDirectoryName(New Uri(GetType(frmMain).Assembly.CodeBase).LocalPath)
+        Dim help As Byte() = IO.File.ReadAllBytes(IO.Path.Combine(folder, "AccessLooker.chm"))
+
+        Assert.Equal("ITSF", Text.Encoding.ASCII.GetString(help, 0, 4))
+    End Sub
+
 End Class

@@ -14,19 +14,25 @@ Module Ui
 
     ''' <summary>テストを順に実行する、ただ一つの UI スレッド（STA）への仕事。</summary>
     Private ReadOnly Work As New Concurrent.BlockingCollection(Of Action)
+    Private UiError As Exception
     Private ReadOnly UiThread As Threading.Thread = StartUiThread()
 
     Private Function StartUiThread() As Threading.Thread
         Dim t As New Threading.Thread(Sub()
-                                         ' Application.Run と同じく、BackgroundWorker の通知が UI スレッドに届くように。
-                                         ' （Mono の WindowsFormsSynchronizationContext は最初に作ったスレッドに届けます。）
-                                         Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
-                                         Dim timer As New Timer With {.Interval = 50}
-                                         AddHandler timer.Tick, AddressOf AnswerDialog
-                                         timer.Start()
-                                         For Each job As Action In Work.GetConsumingEnumerable()
-                                             job()
-                                         Next
+                                         Try
+                                             ' Application.Run と同じく、BackgroundWorker の通知が UI スレッドに届くように。
+                                             ' （Mono の WindowsFormsSynchronizationContext は最初に作ったスレッドに届けます。）
+                                             Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+                                             Dim timer As New Timer With {.Interval = 50}
+                                             AddHandler timer.Tick, AddressOf AnswerDialog
+                                             timer.Start()
+                                             For Each job As Action In Work.GetConsumingEnumerable()
+                                                 job()
+                                             Next
+                                         Catch ex As Exception
+                                             ' X サーバーに繋がらないときなど。
+                                             UiError = ex
+                                         End Try
                                      End Sub)
         t.SetApartmentState(Threading.ApartmentState.STA)
         t.IsBackground = True
@@ -58,7 +64,11 @@ Module Ui
                          done.Set()
                      End Try
                  End Sub)
-        If Not done.Wait(TimeSpan.FromMinutes(1)) Then Throw New TimeoutException("フォームが閉じません（モーダルのまま）")
+        Dim limit As Date = Now.AddMinutes(1)
+        While Not done.Wait(100)
+            If Not UiThread.IsAlive Then Throw New InvalidOperationException("UI スレッドが止まりました", UiError)
+            If Now > limit Then Throw New TimeoutException("フォームが閉じません（モーダルのまま）")
+        End While
         If err IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(err).Throw()
     End Sub
 
