@@ -31,8 +31,7 @@ Public Class ExcelTests
     <Fact>
     Public Sub ExportWritesEachTableToItsOwnSheet()
         Ui.Run(Sub()
-                   Dim f As frmMain = Ui.MainForm()
-                   Ui.Open(f, "sample.mdb")
+                   Dim f As frmMain = Ui.MainForm("sample.mdb")
 
                    Dim book As String = Export(f)
                    Assert.Equal(Sheets(f), book)
@@ -47,8 +46,7 @@ Public Class ExcelTests
     <Fact>
     Public Sub SheetsAreAddedForMoreThanThreeTablesAndLeftBlankForFewer()
         Ui.Run(Sub()
-                   Dim f As frmMain = Ui.MainForm()
-                   Ui.Open(f, "many.mdb")
+                   Dim f As frmMain = Ui.MainForm("many.mdb")
                    Assert.Equal(Sheets(f), Export(f))
 
                    Ui.Open(f, "one.mdb")

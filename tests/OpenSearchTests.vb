@@ -6,8 +6,7 @@ Public Class OpenSearchTests
     <Fact>
     Public Sub OpenShowsEachUserTableWithTypedValues()
         Ui.Run(Sub()
-                   Dim f As frmMain = Ui.MainForm()
-                   Ui.Open(f, "sample.mdb")
+                   Dim f As frmMain = Ui.MainForm("sample.mdb")
 
                    Assert.Equal({"商品", "顧客", "売上明細"}, f.TabCMain.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
                    Assert.Equal({6, 4, 150}, f.DGVs.Select(Function(g) Ui.Column(g, 0).Length))
@@ -31,9 +30,8 @@ Public Class OpenSearchTests
     <Fact>
     Public Sub OpenWithoutUserTablesShowsMessageAndKeepsWindow()
         Ui.Run(Sub()
-                   Dim f As frmMain = Ui.MainForm()
                    Ui.Answer(Ui.Press(DialogResult.OK))
-                   Ui.Open(f, "empty.mdb")
+                   Dim f As frmMain = Ui.MainForm("empty.mdb")
 
                    Assert.Equal({"テーブルが存在しません！"}, Ui.Messages)
                    Assert.Equal({"無題"}, f.TabCMain.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
@@ -44,8 +42,7 @@ Public Class OpenSearchTests
     <Fact>
     Public Sub SearchFiltersTheGridAndClearingRestoresIt()
         Ui.Run(Sub()
-                   Dim f As frmMain = Ui.MainForm()
-                   Ui.Open(f, "sample.mdb")
+                   Dim f As frmMain = Ui.MainForm("sample.mdb")
                    f.TabCMain.SelectedIndex = 2
                    Dim grid As DataGridView = f.DGVs(2)
 
@@ -76,8 +73,7 @@ Public Class OpenSearchTests
     <Fact>
     Public Sub SearchWithoutCriteriaWarnsAndKeepsTheDialog()
         Ui.Run(Sub()
-                   Dim f As frmMain = Ui.MainForm()
-                   Ui.Open(f, "sample.mdb")
+                   Dim f As frmMain = Ui.MainForm("sample.mdb")
                    Dim stayed As Boolean
                    Ui.Answer(Sub(d)
                                  CType(d, dlgSearch).OK_Button.PerformClick()
@@ -95,8 +91,7 @@ Public Class OpenSearchTests
     <Fact>
     Public Sub FailedSearchShowsTheProviderMessageAndKeepsAllRows()
         Ui.Run(Sub()
-                   Dim f As frmMain = Ui.MainForm()
-                   Ui.Open(f, "sample.mdb")
+                   Dim f As frmMain = Ui.MainForm("sample.mdb")
                    ' 文字の列に数値: 商品名=123 は型が合わない。
                    Ui.Answer(Ui.Search("商品名", "123"), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.OK))
                    f.btnSearch.PerformClick()

@@ -4,8 +4,7 @@ Public Class PrintTests
 
     ''' <summary>売上明細（14 列、150 行）を開き、列の幅を width にして選びます。</summary>
     Private Function OpenWide(ByVal width As Integer) As frmMain
-        Dim f As frmMain = Ui.MainForm()
-        Ui.Open(f, "sample.mdb")
+        Dim f As frmMain = Ui.MainForm("sample.mdb")
         f.TabCMain.SelectedIndex = 2
         f.DGVs(2).AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
         For Each c As DataGridViewColumn In f.DGVs(2).Columns
@@ -69,8 +68,7 @@ Public Class PrintTests
     <Fact>
     Public Sub HeaderIsDrawnCentredInItsColumn()
         Ui.Run(Sub()
-                   Dim f As frmMain = Ui.MainForm()
-                   Ui.Open(f, "sample.mdb")
+                   Dim f As frmMain = Ui.MainForm("sample.mdb")
                    Dim grid As DataGridView = f.DGVs(0)
                    Dim page As Image = Ui.Print(f)(0).Image
 

@@ -111,11 +111,15 @@ Module Ui
         Next
     End Sub
 
-    ''' <summary>既定インスタンスの frmMain を、My.Application と同じように作って表示します。</summary>
-    Public Function MainForm() As frmMain
+    ''' <summary>
+    ''' 既定インスタンスの frmMain を、My.Application と同じように作って表示し、
+    ''' file があれば開きます。
+    ''' </summary>
+    Public Function MainForm(Optional ByVal file As String = Nothing) As frmMain
         Dim f As frmMain = Global.AccessLooker.My.MyProject.Forms.frmMain
         f.Show()
         Application.DoEvents()
+        If file IsNot Nothing Then Open(f, file)
         Return f
     End Function
 
