@@ -12,7 +12,6 @@ Namespace Global.Microsoft.Office.Interop.Excel
     Public Class Application
 
         Private ReadOnly m_Workbooks As New Workbooks
-        Private m_Visible As Boolean = False
 
         Public ReadOnly Property Workbooks() As Workbooks
             Get
@@ -20,12 +19,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Public Property Visible() As Boolean
-            Get
-                Return m_Visible
-            End Get
+        ''' <summary>True にすると、ブックを標準出力に書き出します。</summary>
+        Public WriteOnly Property Visible() As Boolean
             Set(ByVal value As Boolean)
-                m_Visible = value
                 If value Then
                     For Each book As Workbook In m_Workbooks.Items
                         book.WriteTo(Console.Out)
