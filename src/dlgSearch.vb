@@ -41,6 +41,10 @@ Public Class dlgSearch
         Dim Incrmnt As Integer
         Dim i As Integer
 
+        '古いコントロールはClearで外すだけではハンドルが残るため、先に破棄
+        Do While Me.pnlData.Controls.Count > 0
+            Me.pnlData.Controls(0).Dispose()
+        Loop
         Me.pnlData.Controls.Clear()
         '配列を追加数で初期化
         ReDim Me.txtData(LastIndex)
@@ -82,10 +86,11 @@ Public Class dlgSearch
         Dim TabIndex As Integer
         Dim i As Integer
         Dim txt As String
+        Dim isText As Boolean
 
         TabIndex = frmMain.TabCMain.SelectedIndex
         'コマンド作成
-        CMD = "select * from " & frmMain.TN(TabIndex) & " where "
+        CMD = "select * from [" & frmMain.TN(TabIndex) & "] where "
         '確認
         If MsgBox("この条件で検索しますか？", MsgBoxStyle.Question + MsgBoxStyle.OkCancel, "確認") = MsgBoxResult.Ok Then
             '１項目以上指定されているか
@@ -93,10 +98,12 @@ Public Class dlgSearch
             For i = 0 To Me.txtData.Length - 1
                 txt = Me.txtData(i).Text
                 If txt <> "" Then
-                    If IsDate(txt) Then
+                    '文字の列は、数値や日付に見える値でもlikeで検索
+                    isText = frmMain.DGVs(TabIndex).Columns(i).ValueType Is GetType(String)
+                    If IsDate(txt) AndAlso Not isText Then
                         txt = "#" & txt & "#"
                     Else
-                        If Not IsNumeric(txt) Then
+                        If Not IsNumeric(txt) OrElse isText Then
                             txt = "'%" & txt.Replace("'", "''") & "%'"
                         End If
                     End If
@@ -105,7 +112,7 @@ Public Class dlgSearch
                         CMD = CMD & " and "
                     End If
                     '項目名
-                    CMD = CMD & lblData(i).Text
+                    CMD = CMD & "[" & lblData(i).Text & "]"
                     If txt.Substring(0, 1) = "'" Then
                         CMD = CMD & " like "
                     Else

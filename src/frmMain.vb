@@ -322,27 +322,31 @@ Public Class frmMain
     Private Sub OpenFile(ByVal FN As String)
         ' The flag makes SelectedIndexChanged ignore tab changes while tabs are rebuilt, because
         ' flgSearched has not yet been resized to the new table count.
+        ' The flag is reset in Finally, so a file that fails to open does not leave it set.
         flgLoading = True
-        Dim S() As String = GetTableName(FN)
+        Try
+            Dim S() As String = GetTableName(FN)
 
-        If S(0) <> "" Then
+            If S(0) <> "" Then
 
-            OpenInit(S, FN)
-            AddTabGrid()
-            OpenTable()
+                OpenInit(S, FN)
+                AddTabGrid()
+                OpenTable()
 
-            ' Every table of a newly opened file starts unfiltered.
-            ReDim flgSearched(TN.Length - 1)
-            If Not btnExcel.Enabled Then
-                btnExcel.Enabled = CheckExcelInstalled()
+                ' Every table of a newly opened file starts unfiltered.
+                ReDim flgSearched(TN.Length - 1)
+                If Not btnExcel.Enabled Then
+                    btnExcel.Enabled = CheckExcelInstalled()
+                End If
+                grpOperate.Enabled = True
+
+            Else
+                MsgBox("テーブルが存在しません！", MsgBoxStyle.Exclamation)
+
             End If
-            grpOperate.Enabled = True
-
-        Else
-            MsgBox("テーブルが存在しません！", MsgBoxStyle.Exclamation)
-
-        End If
-        flgLoading = False
+        Finally
+            flgLoading = False
+        End Try
 
     End Sub
 
@@ -386,9 +390,10 @@ Public Class frmMain
 
                 btnSearch.Text = "データを" & vbNewLine & "検索する"
 
-                btnOpen.Enabled = True
-
                 flgSearched(n) = False
+
+                ' Open is enabled again only when no other tab is still filtered.
+                btnOpen.Enabled = Array.IndexOf(flgSearched, True) < 0
             End If
         End If
     End Sub
@@ -509,8 +514,9 @@ Public Class frmMain
 
                 For j As Integer = 0 To .ColumnCount - 1
                     ' The column format is guessed from the first row's value. Date columns get a
-                    ' full date-time format and numeric columns align right.
-                    colName = .Rows(0).Cells(j).Value.ToString
+                    ' full date-time format and numeric columns align right. A table without rows
+                    ' has only the new-row placeholder, whose value is Nothing and gives "".
+                    colName = Convert.ToString(.Rows(0).Cells(j).Value)
 
                     If IsDate(colName) Then
 
@@ -608,6 +614,11 @@ Public Class frmMain
         For m As Integer = DrawPoint(DrawCount).Y To DGVs(currentTab).RowCount - 2
             Dim height As Integer
 
+            ' A row that would pass the bottom is not drawn. SetStartPoint starts the next page
+            ' with that row.
+            height = DGVs(currentTab).Rows(m).Height
+            If posY + height > usableArea.Height Then Exit For
+
             posX = 0
             For j As Integer = DrawPoint(DrawCount).X To DGVs(currentTab).ColumnCount - 1
                 Dim width As Integer = DGVs(currentTab).Columns(j).Width
@@ -638,10 +649,6 @@ Public Class frmMain
                 End With
 
             Next
-            height = DGVs(currentTab).Rows(m).Height
-            ' A row that would pass the bottom is not counted, and the next page starts from
-            ' DrawPoint, not from where this loop stopped.
-            If posY + height > usableArea.Height Then Exit For
             posY += height
         Next
 
@@ -685,7 +692,7 @@ Public Class frmMain
                 Else
                     Return False
                 End If
-                If total >= usableArea.Width Then
+                If total > usableArea.Width Then
                     If j > drawEnd.Length - 1 Then
                         ReDim Preserve drawEnd(j)
                     End If
@@ -699,7 +706,7 @@ Public Class frmMain
             Next
 
             total = 0
-            For m As Integer = 1 To .RowCount - 2
+            For m As Integer = 0 To .RowCount - 2
                 Dim height As Integer = .Rows(m).Height
 
                 If height < usableArea.Height Then
@@ -710,14 +717,15 @@ Public Class frmMain
 
                 End If
 
-                If total >= usableArea.Height Then
+                If total > usableArea.Height Then
 
                     If i > drawEndRow.Length - 1 Then
                         ReDim Preserve drawEndRow(i)
                     End If
 
                     drawEndRow(i) = m
-                    total = 0
+                    ' Row m opens the next page, so its height starts that page's total.
+                    total = height
                     i += 1
 
                 End If

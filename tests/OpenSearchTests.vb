@@ -24,6 +24,11 @@ Public Class OpenSearchTests
                    Assert.Equal(150, Ui.Column(f.DGVs(2), 0).Length)
                    Assert.True(f.grpOperate.Enabled)
                    Assert.True(f.btnExcel.Enabled)
+
+                   ' 行の無いテーブル（表5）のグリッドには新規行しかありません。
+                   Ui.Open(f, "many.mdb")
+                   Assert.Equal({"表1", "表2", "表3", "表4", "表5"}, f.TabCMain.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
+                   Assert.Empty(Ui.Column(f.DGVs(4), 0))
                End Sub)
     End Sub
 
@@ -67,6 +72,12 @@ Public Class OpenSearchTests
                    Ui.Answer(Ui.Search("日付", "2024/04/13"), Ui.Press(DialogResult.OK))
                    f.btnSearch.PerformClick()
                    Assert.Equal(New Object() {10025}, Ui.Column(grid, 0))
+
+                   ' 文字の列は、数字だけの値でも like（電話 5678 は 03-1234-5678 の行）。
+                   f.TabCMain.SelectedIndex = 1
+                   Ui.Answer(Ui.Search("電話", "5678"), Ui.Press(DialogResult.OK))
+                   f.btnSearch.PerformClick()
+                   Assert.Equal(New Object() {1}, Ui.Column(f.DGVs(1), 0))
                End Sub)
     End Sub
 
@@ -92,12 +103,12 @@ Public Class OpenSearchTests
     Public Sub FailedSearchShowsTheProviderMessageAndKeepsAllRows()
         Ui.Run(Sub()
                    Dim f As frmMain = Ui.MainForm("sample.mdb")
-                   ' 文字の列に数値: 商品名=123 は型が合わない。
-                   Ui.Answer(Ui.Search("商品名", "123"), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.OK))
+                   ' 桁区切りの付いた数値: 単価=1,000 は構文エラー。
+                   Ui.Answer(Ui.Search("単価", "1,000"), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.OK))
                    f.btnSearch.PerformClick()
 
                    Assert.Equal(2, Ui.Messages.Count)
-                   Assert.Contains("String", Ui.Messages(1))
+                   Assert.Contains("Syntax error", Ui.Messages(1))
                    Assert.Equal(6, Ui.Column(f.DGVs(0), 0).Length)
                    Assert.True(f.btnOpen.Enabled)
                End Sub)

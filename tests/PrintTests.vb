@@ -20,35 +20,51 @@ Public Class PrintTests
             Function(y) bmp.GetPixel(x, y).A > 128 AndAlso bmp.GetPixel(x, y).R < 128)).ToList()
     End Function
 
+    ''' <summary>
+    ''' 帯の始まり starts（最後に sizes の数）が、収まる限り詰めた分け方であること: 各帯の合計は
+    ''' limit 以下で、次の帯の最初の 1 つを足すと limit を超えます。
+    ''' </summary>
+    Private Sub AssertFilled(ByVal starts As List(Of Integer), ByVal sizes() As Integer, ByVal limit As Integer)
+        For k As Integer = 0 To starts.Count - 2
+            Dim band As Integer = sizes.Skip(starts(k)).Take(starts(k + 1) - starts(k)).Sum()
+            Assert.InRange(band, 1, limit)
+            If k < starts.Count - 2 Then Assert.True(band + sizes(starts(k + 1)) > limit, "帯 " & k)
+        Next
+    End Sub
+
     <Fact>
     Public Sub PrintJobPutsEveryColumnAndRowOnSomePage()
         Ui.Run(Sub()
                    Dim f As frmMain = OpenWide(90)
                    Dim grid As DataGridView = f.DGVs(2)
+                   Dim margins As Printing.Margins = f.PD.DefaultPageSettings.Margins
+                   Dim width As Integer = f.PD.DefaultPageSettings.PaperSize.Width - (margins.Left + margins.Right)
+                   Dim height As Integer = f.PD.DefaultPageSettings.PaperSize.Height - (margins.Top + margins.Bottom + grid.ColumnHeadersHeight + 20)
 
-                   Dim pages As Integer = Ui.Print(f).Length
+                   ' 列 0～6 と行 0～39 が、幅と高さにちょうど収まるように。
+                   grid.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.None
+                   grid.Columns(0).Width = width - 6 * 90
+                   grid.Rows(0).Height = height - Enumerable.Range(1, 39).Sum(Function(i) grid.Rows(i).Height)
+
+                   Dim pages() As Printing.PreviewPageInfo = Ui.Print(f)
                    Dim points() As Point = GetType(frmMain).GetField("DrawPoint", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
-                   Assert.Equal(points.Length, pages)
-                   Assert.True(pages > 3)
+                   Assert.Equal(points.Length, pages.Length)
+                   Assert.True(pages.Length > 3)
 
-                   ' DrawHeader / DrawValue の描き方: 列は帯の始まりから幅に収まるまで、行は前の行までが高さに収まる間。
-                   With f.PD.DefaultPageSettings
-                       Dim width As Integer = .PaperSize.Width - (.Margins.Left + .Margins.Right)
-                       Dim height As Integer = .PaperSize.Height - (.Margins.Top + .Margins.Bottom + grid.ColumnHeadersHeight + 20)
-                       For j As Integer = 0 To grid.ColumnCount - 1
-                           Dim col As Integer = j
-                           Assert.Contains(points, Function(p) p.X <= col AndAlso _
-                               Enumerable.Range(p.X, col - p.X + 1).Sum(Function(i) grid.Columns(i).Width) <= width)
-                       Next
-                       For r As Integer = 0 To grid.RowCount - 2
-                           Dim row As Integer = r
-                           Assert.Contains(points, Function(p) p.Y <= row AndAlso _
-                               Enumerable.Range(p.Y, row - p.Y).Sum(Function(i) grid.Rows(i).Height) <= height)
-                       Next
-                   End With
+                   ' DrawHeader / DrawValue と同じ境目で、どの列も行もちょうど 1 つの帯に。
+                   Dim widths() As Integer = grid.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.Width).ToArray()
+                   Dim heights() As Integer = grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Height).ToArray()
+                   Dim rows As List(Of Integer) = points.Select(Function(p) p.Y).Distinct().Concat({heights.Length}).ToList()
+                   AssertFilled(points.Select(Function(p) p.X).Distinct().Concat({widths.Length}).ToList(), widths, width)
+                   AssertFilled(rows, heights, height)
+
+                   ' 収まらない行は、1 ページ目の下に描きません。
+                   Dim page As Image = pages(0).Image
+                   Dim bottom As Integer = margins.Top + grid.ColumnHeadersHeight + 20 + heights.Take(rows(1)).Sum()
+                   Assert.Empty(InkedX(page, 0, page.Width, bottom, page.Height))
 
                    ' プレビューの印刷ボタンは同じ PD でもう一度印刷します。
-                   Assert.Equal(pages, Ui.Print(f).Length)
+                   Assert.Equal(pages.Length, Ui.Print(f).Length)
                End Sub)
     End Sub
 

@@ -98,10 +98,11 @@ Module Ui
     End Function
 
     Private Sub AnswerDialog(ByVal sender As Object, ByVal e As EventArgs)
-        Handled.RemoveAll(Function(f) Not f.Visible)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f.Modal AndAlso f.Visible AndAlso Not Handled.Contains(f) Then
                 Handled.Add(f)
+                ' 隠れたら忘れます（dlgSearch のように、次のタイマーまでにまた開くフォームにも答えるように）。
+                AddHandler f.VisibleChanged, AddressOf Forget
                 Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 If text IsNot Nothing Then Messages.Add(text.GetValue(f))
                 ' 答えは Tick の外で実行します（答えが開く次のダイアログにもこのタイマーが届くように）。
@@ -109,6 +110,14 @@ Module Ui
                 If Answers.Count > 0 Then f.BeginInvoke(Answers.Dequeue(), f)
             End If
         Next
+    End Sub
+
+    Private Sub Forget(ByVal sender As Object, ByVal e As EventArgs)
+        Dim f As Form = sender
+        If Not f.Visible Then
+            Handled.Remove(f)
+            RemoveHandler f.VisibleChanged, AddressOf Forget
+        End If
     End Sub
 
     ''' <summary>
