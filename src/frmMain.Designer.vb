@@ -2,7 +2,7 @@
 Partial Class frmMain
     Inherits System.Windows.Forms.Form
 
-    'BFこのフォームで CFされているリソースをクリーンアップするために、dispose をオーバーライドします。
+    'フォームがコンポーネントの一覧をクリーンアップするために dispose をオーバーライドします。
     <System.Diagnostics.DebuggerNonUserCode()> _
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         Try
