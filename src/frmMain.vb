@@ -496,7 +496,7 @@ Public Class frmMain
 
     End Sub
     Private Sub OpenTable()
-        Dim colName As String
+        Dim firstValue As String
         ' Clearing first lets Fill create a fresh table under each name, so tables from the
         ' previous file are not reused.
         DS.Tables.Clear()
@@ -516,13 +516,13 @@ Public Class frmMain
                     ' The column format is guessed from the first row's value. Date columns get a
                     ' full date-time format and numeric columns align right. A table without rows
                     ' has only the new-row placeholder, whose value is Nothing and gives "".
-                    colName = Convert.ToString(.Rows(0).Cells(j).Value)
+                    firstValue = Convert.ToString(.Rows(0).Cells(j).Value)
 
-                    If IsDate(colName) Then
+                    If IsDate(firstValue) Then
 
                         .Columns(j).DefaultCellStyle.Format = "yyyy/MM/dd HH:mm:ss"
 
-                    ElseIf IsNumeric(colName) Then
+                    ElseIf IsNumeric(firstValue) Then
 
                         .Columns(j).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
 
