@@ -158,28 +158,13 @@ Public Class frmMain
     Private Sub PD_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PD.PrintPage
 
         Try
-            Dim gra As Graphics = e.Graphics
-            Dim currentTab As Integer = TabCMain.SelectedIndex
-            Dim posY As Integer = 0
-            Dim topY As Integer = e.PageSettings.Margins.Top
             Dim flgStart As Boolean = SetStartPoint(e)
-            Dim headerHeight As Integer = DGVs(currentTab).ColumnHeadersHeight + 20
             If Not flgStart Then
                 Dim errMsg As String = "サイズが大きすぎるセルがあります！" & vbNewLine & _
                                         "印刷を中止します"
                 MsgBox(errMsg, MsgBoxStyle.Exclamation)
                 Exit Sub
             End If
-
-            Dim usableArea As New Size
-
-            With e.PageSettings
-                usableArea.Width = .PaperSize.Width - (.Margins.Left + .Margins.Right)
-                usableArea.Height = .PaperSize.Height - (.Margins.Top + .Margins.Bottom + headerHeight)
-            End With
-
-            Dim headerTop As Integer = e.PageSettings.Margins.Top
-            Dim Offset As Integer = e.PageSettings.Margins.Left
 
             DrawHeader(e)
             DrawValue(e)
@@ -545,7 +530,6 @@ Public Class frmMain
         Dim gra As Graphics = e.Graphics
         Dim currentTab As Integer = TabCMain.SelectedIndex
         Dim posY As Integer = 0
-        Dim topY As Integer = e.PageSettings.Margins.Top
         Dim headerHeight As Integer = DGVs(currentTab).ColumnHeadersHeight + 20
         Dim usableArea As New Size
 
@@ -592,7 +576,6 @@ Public Class frmMain
         Dim gra As Graphics = e.Graphics
         Dim currentTab As Integer = TabCMain.SelectedIndex
         Dim posY As Integer = 0
-        Dim topY As Integer = e.PageSettings.Margins.Top
         Dim headerHeight As Integer = DGVs(currentTab).ColumnHeadersHeight + 20
         Dim usableArea As New Size
 
