@@ -551,7 +551,7 @@ Public Class frmMain
             If posX + width > usableArea.Width Then Exit For
 
             With DGVs(currentTab).Columns(j).HeaderCell
-                Dim str As String = DGVs(currentTab).Columns(j).HeaderText.ToString
+                Dim str As String = DGVs(currentTab).Columns(j).HeaderText
                 Dim AdjustX As Integer = 0
 
                 If .InheritedStyle.Alignment = DataGridViewContentAlignment.MiddleCenter Then
