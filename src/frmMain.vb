@@ -726,16 +726,16 @@ Public Class frmMain
             End If
 
             total = 0
-            For x As Integer = 0 To i - 1
+            For rowBand As Integer = 0 To i - 1
 
-                For y As Integer = 0 To j - 1
+                For colBand As Integer = 0 To j - 1
 
-                    DrawPoint(total).X = drawEnd(y)
+                    DrawPoint(total).X = drawEnd(colBand)
 
                     If total = 0 Then
                         DrawPoint(0).Y = 0
                     Else
-                        DrawPoint(total).Y = drawEndRow(x)
+                        DrawPoint(total).Y = drawEndRow(rowBand)
                     End If
                     total += 1
                 Next
